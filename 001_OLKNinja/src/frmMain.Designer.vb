@@ -89,11 +89,13 @@ Partial Class frmMain
         '
         'XmlTreeView1
         '
+        Me.XmlTreeView1.AllowDrop = True
         Me.XmlTreeView1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.XmlTreeView1.EnableDeleteNode = True
         Me.XmlTreeView1.EnableEditNode = True
         Me.XmlTreeView1.EnableInsertNode = True
         Me.XmlTreeView1.ImageIndex = -1
+        Me.XmlTreeView1.LabelEdit = True
         Me.XmlTreeView1.Location = New System.Drawing.Point(8, 62)
         Me.XmlTreeView1.Name = "XmlTreeView1"
         Me.XmlTreeView1.SelectedImageIndex = -1

@@ -56,7 +56,7 @@ Partial Public Class frmMain
                 txtSize.Text = SelectedNode.Attributes(2).Value.ToString()
                 txtOffSet2.Text = CInt(txtOffSet1.Text) + CInt(txtSize.Text)
             ElseIf SelectedNode.Name = "mainfiles" Then
-                txtSize.Text = SelectedNode.Attributes(1).Value.ToString()
+                txtSize.Text = SelectedNode.Attributes(2).Value.ToString()
                 txtOffSet1.Text = Long.Parse(SelectedNode.Attributes(1).Value.ToString(), System.Globalization.NumberStyles.HexNumber)
                 txtOffSet2.Text = CInt(txtSize.Text) + CInt(txtOffSet1.Text)
             End If

@@ -1,0 +1,180 @@
+Imports System.IO
+Imports System.Reflection
+Imports OLK_Ninja
+Imports Xunit
+
+Public Class frmMainTests
+    Implements IDisposable
+
+    Private ReadOnly form As New frmMain()
+    ' The folder stays: Mono's file dialog hangs on accepting a name when the folder that it
+    ' last used has gone.
+    Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OLKNinja.Tests")).FullName
+
+    ''' <summary>Offsets are hex in 16-byte units, sizes decimal; a files offset adds its parent's.</summary>
+    Private Const Template As String =
+        "<olk id=""root.olk"">" &
+        "<mainfiles id=""main.bin"" offset=""2"" size=""64"">" &
+        "<files id=""part.bin"" offset=""1A"" size=""16""/><files id=""next.bin"" offset=""3"" size=""8""/><files id=""last.bin"" offset=""4"" size=""8""/>" &
+        "</mainfiles>" &
+        "<mainfiles id=""stage.bin"" offset=""10"" size=""32""/>" &
+        "</olk>"
+
+    Public Sub New()
+        Array.ForEach(Directory.GetFiles(folder), AddressOf File.Delete)
+        form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Close()
+    End Sub
+
+    Private Function Find(Of T As Control)(ByVal name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    Private Function Tree() As XmlTreeView.XmlTreeView
+        Return Find(Of XmlTreeView.XmlTreeView)("XmlTreeView1")
+    End Function
+
+    Private Function Click(ByVal button As String, ByVal ParamArray answers() As String) As List(Of String)
+        Return Dialogs.Run(AddressOf Find(Of Button)(button).PerformClick, answers)
+    End Function
+
+    Private Function WriteFile(ByVal name As String, ByVal text As String) As String
+        Dim file As String = Path.Combine(folder, name)
+        System.IO.File.WriteAllText(file, text)
+        Return file
+    End Function
+
+    Private Sub LoadXml(Optional ByVal text As String = Template)
+        Assert.Empty(Click("btnLoad", WriteFile("template.xml", text)))
+    End Sub
+
+    Private Function Ids(ByVal nodes As TreeNodeCollection) As String()
+        Return nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()
+    End Function
+
+    Private Function XmlIds(ByVal xpath As String) As String()
+        Return Tree().ActiveXmlDocument.SelectNodes(xpath).Cast(Of Xml.XmlNode)().Select(Function(n) n.Attributes("id").Value).ToArray()
+    End Function
+
+    ''' <summary>Raises one of the tree's own events, as the window system would.</summary>
+    Private Sub Raise(ByVal name As String, ByVal args As EventArgs)
+        GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Tree(), {args})
+    End Sub
+
+    ''' <summary>Presses a node with a mouse button and lets go of it over another node.</summary>
+    Private Sub Drag(ByVal button As MouseButtons, ByVal node As TreeNode, ByVal target As TreeNode)
+        Raise("OnMouseDown", New MouseEventArgs(button, 1, node.Bounds.X + 2, node.Bounds.Y + 2, 0))
+        Dim over As Drawing.Point = Tree().PointToScreen(New Drawing.Point(target.Bounds.X + 2, target.Bounds.Y + 2))
+        For Each name In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
+            Raise(name, New DragEventArgs(New DataObject(node), 0, over.X, over.Y, DragDropEffects.Move, DragDropEffects.None))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub StartOpensTheMainWindow()
+        Assert.Equal("OLK Ninja", Dialogs.StartAndClose(GetType(frmMain).Assembly))
+    End Sub
+
+    <Fact>
+    Public Sub LoadXmlShowsTheIdsAsATreeAndRefusesOtherNames()
+        LoadXml()
+        Assert.Equal({"main.bin", "stage.bin"}, Ids(Tree().Nodes))
+        Assert.Equal({"part.bin", "next.bin", "last.bin"}, Ids(Tree().Nodes(0).Nodes))
+
+        Dim messages = Click("btnLoad", WriteFile("template.txt", Template))
+        Assert.Equal({"Didn't Find an XML File: Invalid type or File Not Selected."}, messages)
+    End Sub
+
+    <Fact>
+    Public Sub SelectingFilesAndMainfilesFillsOffsetsAndSize()
+        LoadXml()
+        ' 1A + 2 = 26 + 2; the end adds the size.
+        Tree().SelectedNode = Tree().Nodes(0).Nodes(0)
+        Assert.Equal({"28", "44", "16"}, {Find(Of TextBox)("txtOffSet1").Text, Find(Of TextBox)("txtOffSet2").Text, Find(Of TextBox)("txtSize").Text})
+        Tree().SelectedNode = Tree().Nodes(0)
+        Assert.Equal({"2", "66", "64"}, {Find(Of TextBox)("txtOffSet1").Text, Find(Of TextBox)("txtOffSet2").Text, Find(Of TextBox)("txtSize").Text})
+    End Sub
+
+    <Fact>
+    Public Sub LoadOlkShowsThePathAndEnablesExport()
+        Assert.Equal({": No File Loaded"}, Click("btnFile", New String() {Nothing}))
+        Assert.False(Find(Of Button)("btnExport").Enabled)
+
+        Dim archive As String = WriteFile("root.olk", "archive")
+        Assert.Empty(Click("btnFile", archive))
+        Assert.Equal(archive, Find(Of TextBox)("txtFile").Text)
+        Assert.True(Find(Of Button)("btnExport").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesSizeBytesFromTheOffsetPlusTheFlagOfTheId()
+        Dim archive As Byte() = Enumerable.Range(0, &H4100).Select(Function(i) CByte(i Mod 251)).ToArray()
+        File.WriteAllBytes(Path.Combine(folder, "root.olk"), archive)
+        Dim ids As String() = {"cpudata.bin", "cdata.bin", "stage.bin", "human.bin", "human.olk", "other.bin"}
+        Dim flags As Integer() = {&H800, &H2800, &H2000, &H4000, 0, 0}
+        LoadXml("<olk>" & String.Concat(ids.Select(Function(id) "<mainfiles id=""" & id & """ offset=""1"" size=""16""/>")) & "</olk>")
+        Click("btnFile", Path.Combine(folder, "root.olk"))
+
+        For index As Integer = 0 To ids.Length - 1
+            Tree().SelectedNode = Tree().Nodes(index)
+            Dim exported As String = Path.Combine(folder, index & ".bin")
+            Assert.Empty(Click("btnExport", exported))
+            Assert.Equal(archive.Skip(16 + flags(index)).Take(16), File.ReadAllBytes(exported))
+        Next
+
+        Assert.Equal({"Export Error: You didn't select a valid directory, please try your export again."}, Click("btnExport", New String() {Nothing}))
+    End Sub
+
+    <Fact>
+    Public Sub AboutAndHelpShowTheirMessages()
+        Assert.StartsWith("About OLK Ninja: OLK Ninja is an XML based file parsing system.", Click("btnAbout").Single())
+        Assert.StartsWith("OLK Ninja QuickHelp: In order to extract any files", Click("btnHelp").Single())
+    End Sub
+
+    <Fact>
+    Public Sub F2RenameWritesTheNewTextIntoTheIdAttribute()
+        LoadXml()
+        Dim node As TreeNode = Tree().Nodes(0).Nodes(1)
+        Tree().SelectedNode = node
+        ' Windows starts a label edit only in a tree that allows them.
+        Assert.True(Tree().LabelEdit)
+        Raise("OnKeyDown", New KeyEventArgs(Keys.F2))
+        Assert.True(node.IsEditing)
+        Tree().Controls.OfType(Of TextBox)().Single().Text = "renamed.bin"
+        node.EndEdit(False)
+        Assert.Equal({"part.bin", "renamed.bin", "last.bin"}, XmlIds("//files"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesANestedNodeButNotATopLevelOne()
+        LoadXml()
+        Tree().SelectedNode = Tree().Nodes(0).Nodes(0)
+        Raise("OnKeyDown", New KeyEventArgs(Keys.Delete))
+        Assert.Equal({"next.bin", "last.bin"}, Ids(Tree().Nodes(0).Nodes))
+        Assert.Equal({"next.bin", "last.bin"}, XmlIds("//files"))
+
+        Tree().SelectedNode = Tree().Nodes(1)
+        Raise("OnKeyDown", New KeyEventArgs(Keys.Delete))
+        Assert.Equal({"main.bin", "stage.bin"}, Ids(Tree().Nodes))
+        Assert.Equal({"main.bin", "stage.bin"}, XmlIds("/olk/mainfiles"))
+    End Sub
+
+    <Fact>
+    Public Sub LeftDragMovesANodeUnderAnotherAndRightDragSwapsSiblings()
+        LoadXml()
+        ' The window system hands drag events only to a control that allows drops.
+        Assert.True(Tree().AllowDrop)
+        Tree().ExpandAll()
+        Drag(MouseButtons.Left, Tree().Nodes(0).Nodes(2), Tree().Nodes(1))
+        Assert.Equal({"last.bin"}, Ids(Tree().Nodes(1).Nodes))
+        Assert.Equal({"last.bin"}, XmlIds("//mainfiles[@id='stage.bin']/files"))
+
+        Drag(MouseButtons.Right, Tree().Nodes(0).Nodes(0), Tree().Nodes(0).Nodes(1))
+        Assert.Equal({"next.bin", "part.bin"}, Ids(Tree().Nodes(0).Nodes))
+        Assert.Equal({"next.bin", "part.bin"}, XmlIds("//mainfiles[@id='main.bin']/files"))
+    End Sub
+
+End Class
