@@ -496,7 +496,7 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
     End Sub
 
     Private Sub XmlTreeView_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        Select Case e.KeyValue
+        Select Case e.KeyCode
 
             Case System.Windows.Forms.Keys.F2
                 If EnableEditNode = True Then
