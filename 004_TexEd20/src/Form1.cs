@@ -814,7 +814,7 @@ namespace TexEd_2._0
 			if (strMips.ToString() == "1")
 				bfs.Write(System.Convert.ToByte(0x00));
 			else
-				bfs.Write(System.Convert.ToByte(int.Parse("0" + strMips.ToString(), System.Globalization.NumberStyles.HexNumber)));
+				bfs.Write(System.Convert.ToByte(strMips.ToString()));
 					
 			// Three bytes finish the mip count dword and 44 reserved bytes follow, bringing the
 			// header to 76 bytes, where the pixel format begins.

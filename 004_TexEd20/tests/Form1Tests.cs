@@ -97,7 +97,7 @@ namespace TexEd_2._0.Tests
 
 		/// <summary>
 		/// The data after three records, in 4x4 blocks: a red 8x8 DXT1 at 0x80, a red 8x8 DXT5 of
-		/// two levels with alpha 0x80 at 0xa0, and an opaque blue 8x8 DXT2 at 0xf0.
+		/// ten levels (those under 4 pixels hold no bytes) with alpha 0x80 at 0xa0, and an opaque blue 8x8 DXT2 at 0xf0.
 		/// </summary>
 		static readonly byte[] Data = Repeat(4, 0, 0xf8, 0, 0, 0, 0, 0, 0)
 			.Concat(Repeat(5, 0x80, 0x80, 0, 0, 0, 0, 0, 0, 0, 0xf8, 0, 0, 0, 0, 0, 0))
@@ -114,7 +114,7 @@ namespace TexEd_2._0.Tests
 
 		string Archive()
 		{
-			return Vxt(Data, Record(0x1b, 0x24, 0x80, 0x0c, 8, 1), Record(0x1b, 0x25, 0xa0, 0x0f, 8, 2), Record(0x09, 0x24, 0xf0, 0x0e, 8, 1));
+			return Vxt(Data, Record(0x1b, 0x24, 0x80, 0x0c, 8, 1), Record(0x1b, 0x25, 0xa0, 0x0f, 8, 10), Record(0x09, 0x24, 0xf0, 0x0e, 8, 1));
 		}
 
 		void Load(string path)
@@ -127,7 +127,7 @@ namespace TexEd_2._0.Tests
 		{
 			Load(Archive());
 			Assert.Equal(new[] { "Tex0", "Specular", "DXT1", "8", "8", "1", "00000080", "32" }, Row(0));
-			Assert.Equal(new[] { "Tex1", "Transparent B", "DXT5", "8", "8", "2", "000000a0", "80" }, Row(1));
+			Assert.Equal(new[] { "Tex1", "Transparent B", "DXT5", "8", "8", "10", "000000a0", "80" }, Row(1));
 			Assert.Equal(new[] { "Tex2", "Transparent A", "DXT2", "8", "8", "1", "000000f0", "64" }, Row(2));
 		}
 
@@ -194,7 +194,7 @@ namespace TexEd_2._0.Tests
 			BitConverter.GetBytes(0x21007).CopyTo(header, 8);
 			header[12] = 8;
 			header[16] = 8;
-			header[28] = 2;
+			header[28] = 10;
 			header[76] = 32;
 			header[80] = 4;
 			Encoding.ASCII.GetBytes("DXT5").CopyTo(header, 84);
