@@ -19,20 +19,21 @@ Friend Module Dialogs
                 Sub()
                     For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                         Dim kind As String = form.GetType().Name
-                        Dim button As IButtonControl = form.AcceptButton
                         If answered.Contains(form) OrElse (kind <> "MessageBoxForm" AndAlso kind <> "DialogForm") Then
                             Continue For
-                        ElseIf kind = "MessageBoxForm" Then
+                        End If
+                        answered.Add(form)
+                        Dim button As IButtonControl = form.AcceptButton
+                        If kind = "MessageBoxForm" Then
                             messages.Add(form.Text & ": " & CStr(form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)))
-                            answered.Add(form)
-                        ElseIf answers(nextAnswer) Is Nothing Then
-                            button = form.CancelButton
-                            answered.Add(form)
-                            nextAnswer += 1
                         Else
-                            form.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = answers(nextAnswer)
-                            answered.Add(form)
+                            Dim answer As String = answers(nextAnswer)
                             nextAnswer += 1
+                            If answer Is Nothing Then
+                                button = form.CancelButton
+                            Else
+                                form.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = answer
+                            End If
                         End If
                         ' The press comes after this tick, so that a message box that it opens is
                         ' answered by the next one.

@@ -27,24 +27,19 @@ namespace TexEd_2._0.Tests
 					foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
 					{
 						string kind = form.GetType().Name;
-						IButtonControl button = form.AcceptButton;
 						if (answered.Contains(form) || (kind != "MessageBoxForm" && kind != "DialogForm"))
 							continue;
-						else if (kind == "MessageBoxForm")
-						{
+						answered.Add(form);
+						IButtonControl button = form.AcceptButton;
+						if (kind == "MessageBoxForm")
 							messages.Add(form.Text + ": " + form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form));
-							answered.Add(form);
-						}
-						else if (answers[next] == null)
-						{
-							button = form.CancelButton;
-							answered.Add(form);
-							next++;
-						}
 						else
 						{
-							form.Controls.OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = answers[next++];
-							answered.Add(form);
+							string answer = answers[next++];
+							if (answer == null)
+								button = form.CancelButton;
+							else
+								form.Controls.OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = answer;
 						}
 						// The press comes after this tick, so that a message box that it opens is
 						// answered by the next one.
