@@ -1166,16 +1166,18 @@ namespace TexEd_2._0
 			// bytes from the DDS after its 128-byte header, then the archive tail. CreateNew
 			// throws if temp.dxt already exists, and the catch reports it before the archive is
 			// touched.
+			FileStream fsTemp = null;
+			FileStream fsVXT = null;
 			try
 			{
 				// Open Temp file
-				FileStream fsTemp = new FileStream("temp.dxt", FileMode.CreateNew);
+				fsTemp = new FileStream("temp.dxt", FileMode.CreateNew);
 
 				// Setup Temp Writer
 				BinaryWriter brTemp = new BinaryWriter(fsTemp);
 				
 				// Open VXT file
-				FileStream fsVXT = new FileStream(txtFile.Text, FileMode.Open);
+				fsVXT = new FileStream(txtFile.Text, FileMode.Open);
 
 				// Read the contents of the VXT
 				BinaryReader brVXT = new BinaryReader(fsVXT);
@@ -1237,6 +1239,10 @@ namespace TexEd_2._0
 			}
 			catch (Exception ex)
 			{
+				// A failed import closes what it opened and drops its temp.dxt, unless the old
+				// archive is already deleted and temp.dxt is all that is left of it.
+				if (fsVXT != null) { fsVXT.Close(); }
+				if (fsTemp != null && File.Exists(txtFile.Text)) { fsTemp.Close(); File.Delete("temp.dxt"); }
 				MessageBox.Show("Error Importing File!\n" + "Error Type: " + ex.ToString());
 			}
 			finally
