@@ -33,6 +33,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
         txtXMLFile.Text = strLoad
+        xmlDocument = New XmlDataDocument()
         xmlDocument.Load(strLoad)
         XmlTreeView1.XPathFilter = "attribute::id"
         XmlTreeView1.Load(xmlDocument)

@@ -64,13 +64,24 @@ Public Class frmMainTests
         GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Tree(), {args})
     End Sub
 
-    ''' <summary>Presses a node with a mouse button and lets go of it over another node.</summary>
-    Private Sub Drag(ByVal button As MouseButtons, ByVal node As TreeNode, ByVal target As TreeNode)
+    ''' <summary>
+    ''' Presses a node with a mouse button, moves it over each point of the tree in turn and lets
+    ''' go. As the window system does, each event starts with the allowed effect, and the drop
+    ''' comes only if the last DragOver left an effect.
+    ''' </summary>
+    Private Sub Drag(ByVal button As MouseButtons, ByVal node As TreeNode, ByVal ParamArray path() As Drawing.Point)
+        Dim at = Function(name As String, target As Drawing.Point) As DragDropEffects
+                     Dim over As Drawing.Point = Tree().PointToScreen(target + New Drawing.Size(2, 2))
+                     Dim args As New DragEventArgs(New DataObject(node), 0, over.X, over.Y, DragDropEffects.Move, DragDropEffects.Move)
+                     Raise(name, args)
+                     Return args.Effect
+                 End Function
         Raise("OnMouseDown", New MouseEventArgs(button, 1, node.Bounds.X + 2, node.Bounds.Y + 2, 0))
-        Dim over As Drawing.Point = Tree().PointToScreen(New Drawing.Point(target.Bounds.X + 2, target.Bounds.Y + 2))
-        For Each name In {"OnDragEnter", "OnDragOver", "OnDragDrop"}
-            Raise(name, New DragEventArgs(New DataObject(node), 0, over.X, over.Y, DragDropEffects.Move, DragDropEffects.None))
+        Dim effect As DragDropEffects = at("OnDragEnter", path(0))
+        For Each target In path
+            effect = at("OnDragOver", target)
         Next
+        If effect <> DragDropEffects.None Then at("OnDragDrop", path.Last())
     End Sub
 
     <Fact>
@@ -86,6 +97,9 @@ Public Class frmMainTests
 
         Dim messages = Click("btnLoad", WriteFile("template.txt", Template))
         Assert.Equal({"Didn't Find an XML File: Invalid type or File Not Selected."}, messages)
+
+        LoadXml("<olk><mainfiles id=""other.bin"" offset=""1"" size=""8""/></olk>")
+        Assert.Equal({"other.bin"}, Ids(Tree().Nodes))
     End Sub
 
     <Fact>
@@ -168,13 +182,40 @@ Public Class frmMainTests
         ' The window system hands drag events only to a control that allows drops.
         Assert.True(Tree().AllowDrop)
         Tree().ExpandAll()
-        Drag(MouseButtons.Left, Tree().Nodes(0).Nodes(2), Tree().Nodes(1))
+        Drag(MouseButtons.Left, Tree().Nodes(0).Nodes(2), Tree().Nodes(1).Bounds.Location)
         Assert.Equal({"last.bin"}, Ids(Tree().Nodes(1).Nodes))
         Assert.Equal({"last.bin"}, XmlIds("//mainfiles[@id='stage.bin']/files"))
 
-        Drag(MouseButtons.Right, Tree().Nodes(0).Nodes(0), Tree().Nodes(0).Nodes(1))
+        Drag(MouseButtons.Right, Tree().Nodes(0).Nodes(0), Tree().Nodes(0).Nodes(1).Bounds.Location)
         Assert.Equal({"next.bin", "part.bin"}, Ids(Tree().Nodes(0).Nodes))
         Assert.Equal({"next.bin", "part.bin"}, XmlIds("//mainfiles[@id='main.bin']/files"))
+    End Sub
+
+    <Fact>
+    Public Sub DragsOverTheEmptyAreaOrBetweenTopLevelNodesChangeNothing()
+        LoadXml()
+        Tree().ExpandAll()
+        Dim below As New Drawing.Point(2, Tree().Nodes(1).Bounds.Bottom + 20)
+        Dim nodes As TreeNodeCollection = Tree().Nodes(0).Nodes
+        ' A left drag let go below the last node moves nothing.
+        Drag(MouseButtons.Left, nodes(2), Tree().Nodes(1).Bounds.Location, below)
+        ' Mono's tree fails on a mouse move in a drag when no node is selected.
+        Raise("OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, below.X, below.Y, 0))
+        Assert.Same(Tree().Nodes(1), Tree().SelectedNode)
+        Assert.Equal({"part.bin", "next.bin", "last.bin"}, XmlIds("//files"))
+
+        ' A right drag keeps the swaps made before it left the nodes.
+        Dim part As TreeNode = nodes(0)
+        Drag(MouseButtons.Right, part, nodes(1).Bounds.Location, nodes(2).Bounds.Location, below)
+        Assert.Same(part, Tree().SelectedNode)
+        Assert.Equal({"next.bin", "last.bin", "part.bin"}, Ids(nodes))
+        Assert.Equal({"next.bin", "last.bin", "part.bin"}, XmlIds("//files"))
+
+        ' Only nodes under the same parent node swap.
+        Drag(MouseButtons.Right, Tree().Nodes(0), Tree().Nodes(1).Bounds.Location)
+        Assert.Equal({"main.bin", "stage.bin"}, Ids(Tree().Nodes))
+        Assert.Equal({"main.bin", "stage.bin"}, XmlIds("/olk/mainfiles"))
+        Assert.Equal({"next.bin", "last.bin", "part.bin"}, XmlIds("/olk/mainfiles[1]/files"))
     End Sub
 
 End Class

@@ -289,6 +289,7 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
         ' Get the node under the mouse.
         pt = PointToClient(New Point(e.X, e.Y))
         tree_node = GetNodeAt(pt)
+        If tree_node Is Nothing Then Exit Sub
         ' DragOver fires on every mouse move. The work is repeated only when the pointer reaches a
         ' different node.
         If tree_node Is last_drop_node Then
@@ -310,8 +311,9 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
         If right_mouse_drag = True Then
             parent_node = tree_node.Parent
 
-            ' See if we are trying to drop onto our parent.
-            If drag_node.Parent Is parent_node Then
+            ' See if we are trying to drop onto a sibling. Top-level nodes have no parent node
+            ' and stay in place.
+            If drag_node.Parent Is parent_node And Not (parent_node Is Nothing) Then
                 ' Reposition child nodes
                 ReDim new_nodes(parent_node.Nodes.Count)
                 j = new_nodes.Length - 1
