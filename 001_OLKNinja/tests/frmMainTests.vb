@@ -77,7 +77,8 @@ Public Class frmMainTests
                      Return args.Effect
                  End Function
         Raise("OnMouseDown", New MouseEventArgs(button, 1, node.Bounds.X + 2, node.Bounds.Y + 2, 0))
-        Dim effect As DragDropEffects = at("OnDragEnter", path(0))
+        at("OnDragEnter", path(0))
+        Dim effect As DragDropEffects
         For Each target In path
             effect = at("OnDragOver", target)
         Next

@@ -210,18 +210,12 @@ namespace TexEd_2._0.Tests
 			byte[] before = File.ReadAllBytes(path);
 			List.Items[0].Selected = true;
 			string dds = Path.Combine(dir, "in.dds");
-			byte[] texture = Enumerable.Repeat((byte)7, 32).ToArray();
-			File.WriteAllBytes(dds, new byte[128].Concat(texture).ToArray());
-			Assert.Empty(Dialogs.Run(Find<Button>("btnImport").PerformClick, dds));
-			byte[] after = File.ReadAllBytes(path);
-			Assert.Equal(before.Take(0x80).Concat(texture).Concat(before.Skip(0x80 + 32)), after);
-
 			File.WriteAllBytes(dds, new byte[128 + 31]);
 			Assert.StartsWith(": Error Importing File!", Dialogs.Run(Find<Button>("btnImport").PerformClick, dds).Single());
-			Assert.Equal(after, File.ReadAllBytes(path));
+			Assert.Equal(before, File.ReadAllBytes(path));
 
 			// The failed import leaves nothing behind that stops the next one.
-			texture = Enumerable.Repeat((byte)9, 32).ToArray();
+			byte[] texture = Enumerable.Repeat((byte)7, 32).ToArray();
 			File.WriteAllBytes(dds, new byte[128].Concat(texture).ToArray());
 			Assert.Empty(Dialogs.Run(Find<Button>("btnImport").PerformClick, dds));
 			Assert.Equal(before.Take(0x80).Concat(texture).Concat(before.Skip(0x80 + 32)), File.ReadAllBytes(path));
