@@ -26,8 +26,7 @@ Partial Public Class frmMain
         btnLoad.Enabled = False
         dlgOpen.ShowDialog()
         strLoad = dlgOpen.FileName
-        ' EndsWith is case-sensitive, so a name ending in ".XML" is rejected.
-        If strLoad = "" Or strLoad.EndsWith(".xml") = False Then
+        If strLoad = "" Or strLoad.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) = False Then
             MessageBox.Show("Invalid type or File Not Selected.", "Didn't Find an XML File")
             btnLoad.Enabled = True
             Exit Sub
@@ -69,6 +68,12 @@ Partial Public Class frmMain
         Dim selectedNode As XmlNode
         btnExport.Enabled = False
         selectedNode = XmlTreeView1.XmlDropTarget
+        ' Offset and size are there only once a files or mainfiles node has been selected.
+        If selectedNode Is Nothing OrElse txtSize.Text = "" Then
+            MessageBox.Show("Select a files or mainfiles node to export.", "Export Error")
+            btnExport.Enabled = True
+            Exit Sub
+        End If
 
         ' The first match wins, and any id containing "olk" always gets flag 0.
         If selectedNode.Attributes(0).Value.IndexOf("cpudata") <> -1 And selectedNode.Attributes(0).Value.IndexOf("olk") = -1 Then
@@ -96,7 +101,8 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Copies lngSize bytes of the archive, starting at lngOffset * 16 + lngFlag, into strFileName.
+    ''' Copies lngSize bytes of the archive, starting at lngOffset * 16 + lngFlag, into strFileName,
+    ''' or as many of them as the archive holds.
     ''' lngFlag must already be set by btnExport_Click.
     ''' </summary>
     Private Function ExportFile(ByVal strFileName As String, ByVal lngOffset As Long, ByVal lngSize As Long)
@@ -104,7 +110,7 @@ Partial Public Class frmMain
         Dim arrInputBuffer() As Byte
         Dim fs As FileStream
         Dim offset_convert As Long
-        Dim br As BinaryReader = New BinaryReader(File.Open(txtFile.Text, FileMode.Open))
+        Dim br As BinaryReader = New BinaryReader(File.OpenRead(txtFile.Text))
 
         ' Offsets are stored in 16-byte units, and the flag is added as a raw byte count. For
         ' example, an offset of 5 with flag &H800 (2048) gives 80 + 2048 = 2128.
@@ -118,7 +124,7 @@ Partial Public Class frmMain
         fs = New FileStream(strFileName, FileMode.Create)
         Dim bw As BinaryWriter = New BinaryWriter(fs)
 
-        For intCtr = 0 To lngSize - 1
+        For intCtr = 0 To arrInputBuffer.Length - 1
             bw.Write(arrInputBuffer(intCtr))
         Next
 

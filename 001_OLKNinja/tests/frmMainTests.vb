@@ -122,6 +122,8 @@ Public Class frmMainTests
         Assert.Empty(Click("btnFile", archive))
         Assert.Equal(archive, Find(Of TextBox)("txtFile").Text)
         Assert.True(Find(Of Button)("btnExport").Enabled)
+        ' Before an XML is loaded, there is nothing to export.
+        Assert.Equal({"Export Error: Select a files or mainfiles node to export."}, Click("btnExport"))
     End Sub
 
     <Fact>
@@ -141,6 +143,11 @@ Public Class frmMainTests
         Next
 
         Assert.Equal({"Export Error: You didn't select a valid directory, please try your export again."}, Click("btnExport", New String() {Nothing}))
+
+        ' An archive that ends first gives the bytes that it holds.
+        LoadXml("<olk><mainfiles id=""tail.bin"" offset=""40F"" size=""64""/></olk>")
+        Assert.Empty(Click("btnExport", Path.Combine(folder, "tail.bin")))
+        Assert.Equal(archive.Skip(&H40F0), File.ReadAllBytes(Path.Combine(folder, "tail.bin")))
     End Sub
 
     <Fact>
