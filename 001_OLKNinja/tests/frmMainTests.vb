@@ -11,10 +11,13 @@ Public Class frmMainTests
     ' last used has gone.
     Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OLKNinja.Tests")).FullName
 
-    ''' <summary>Offsets are hex in 16-byte units, sizes decimal; a files offset adds its parent's.</summary>
+    ''' <summary>
+    ''' Offsets are hex in 16-byte units, sizes decimal; a files offset adds its parent's. The
+    ''' comment is not shown in the tree.
+    ''' </summary>
     Private Const Template As String =
         "<olk id=""root.olk"">" &
-        "<mainfiles id=""main.bin"" offset=""2"" size=""64"">" &
+        "<mainfiles id=""main.bin"" offset=""2"" size=""64""><!-- parts -->" &
         "<files id=""part.bin"" offset=""1A"" size=""16""/><files id=""next.bin"" offset=""3"" size=""8""/><files id=""last.bin"" offset=""4"" size=""8""/>" &
         "</mainfiles>" &
         "<mainfiles id=""stage.bin"" offset=""10"" size=""32""/>" &
@@ -67,7 +70,7 @@ Public Class frmMainTests
     ''' <summary>
     ''' Presses a node with a mouse button, moves it over each point of the tree in turn and lets
     ''' go. As the window system does, each event starts with the allowed effect, and the drop
-    ''' comes only if the last DragOver left an effect.
+    ''' comes only if the last DragOver left an effect; else the drag leaves.
     ''' </summary>
     Private Sub Drag(ByVal button As MouseButtons, ByVal node As TreeNode, ByVal ParamArray path() As Drawing.Point)
         Dim at = Function(name As String, target As Drawing.Point) As DragDropEffects
@@ -82,7 +85,7 @@ Public Class frmMainTests
         For Each target In path
             effect = at("OnDragOver", target)
         Next
-        If effect <> DragDropEffects.None Then at("OnDragDrop", path.Last())
+        If effect <> DragDropEffects.None Then at("OnDragDrop", path.Last()) Else Raise("OnDragLeave", EventArgs.Empty)
     End Sub
 
     <Fact>
@@ -197,6 +200,29 @@ Public Class frmMainTests
         Drag(MouseButtons.Right, Tree().Nodes(0).Nodes(0), Tree().Nodes(0).Nodes(1).Bounds.Location)
         Assert.Equal({"next.bin", "part.bin"}, Ids(Tree().Nodes(0).Nodes))
         Assert.Equal({"next.bin", "part.bin"}, XmlIds("//mainfiles[@id='main.bin']/files"))
+        ' The boxes show the dragged node's own offsets.
+        Assert.Equal("28", Find(Of TextBox)("txtOffSet1").Text)
+
+        ' A node does not go below itself.
+        Drag(MouseButtons.Left, Tree().Nodes(0), Tree().Nodes(0).Nodes(0).Bounds.Location)
+        Assert.Equal({"main.bin", "stage.bin"}, XmlIds("/olk/mainfiles"))
+        Assert.Equal({"next.bin", "part.bin"}, Ids(Tree().Nodes(0).Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub RightDragsThatSkipANodeOrEndWithoutADropKeepTheXmlInStep()
+        LoadXml()
+        Tree().ExpandAll()
+        Dim nodes As TreeNodeCollection = Tree().Nodes(0).Nodes
+        ' Skipping next.bin gives what passing over it gives.
+        Drag(MouseButtons.Right, nodes(0), nodes(2).Bounds.Location)
+        Assert.Equal({"next.bin", "last.bin", "part.bin"}, Ids(nodes))
+        Assert.Equal({"next.bin", "last.bin", "part.bin"}, XmlIds("//files"))
+
+        ' Let go over a node of another parent, where no drop is allowed.
+        Drag(MouseButtons.Right, nodes(2), nodes(1).Bounds.Location, Tree().Nodes(1).Bounds.Location)
+        Assert.Equal({"next.bin", "part.bin", "last.bin"}, Ids(nodes))
+        Assert.Equal({"next.bin", "part.bin", "last.bin"}, XmlIds("//files"))
     End Sub
 
     <Fact>

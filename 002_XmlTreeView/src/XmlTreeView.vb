@@ -196,12 +196,14 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
             drop_xml_node.AppendChild(drag_xml_node)
         Else
             Dim i As Integer
+            Dim siblings As System.Xml.XmlNodeList = drop_xml_node.SelectNodes("*[" & xpath_filter & "]")
 
-            ' Inserts before the child at the tree index. If the index is past the last child, the
-            ' loop ends without inserting and the node is appended.
-            For i = 0 To drop_xml_node.ChildNodes.Count - 1
+            ' Inserts before the shown child at the tree index, counting only the children that
+            ' the filter shows. If the index is past the last one, the loop ends without
+            ' inserting and the node is appended.
+            For i = 0 To siblings.Count - 1
                 If i = drag_node.Index Then
-                    drop_xml_node.InsertBefore(drag_xml_node, drop_xml_node.ChildNodes(i))
+                    drop_xml_node.InsertBefore(drag_xml_node, siblings(i))
                     Exit Sub
                 End If
             Next
@@ -227,6 +229,17 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
         End If
     End Sub
 
+    Private Sub XmlTreeView_DragLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DragLeave
+        ' A drag of a node that leaves or ends without a drop here brings the XML in line with
+        ' the place that a right drag has already given the node in the tree.
+        If drag_drop_active AndAlso Not (drag_node Is Nothing) AndAlso Me.buildXPathQuery(drag_node) <> xpath_remove_query Then
+            swapXmlDocumentNodes()
+            xpath_remove_query = Me.buildXPathQuery(drag_node)
+            OnAfterSelect(New TreeViewEventArgs(SelectedNode))
+        End If
+        drag_drop_active = False
+    End Sub
+
     Private Sub XmlTreeView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Dim target_node As TreeNode
         Dim pt As Point
@@ -237,9 +250,11 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
         End If
 
         ' For a right drag the tree was already reordered during DragOver, so only the XML is
-        ' updated here.
+        ' updated here. The node was selected before its XML moved, so its selection is raised
+        ' again for those that read XmlDropTarget.
         If right_mouse_drag = True Then
             swapXmlDocumentNodes()
+            OnAfterSelect(New TreeViewEventArgs(SelectedNode))
 
             ' Clearing the drag state means the next move needs a fresh MouseDown.
             drag_node = Nothing
@@ -326,14 +341,15 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
                     parent_node.Nodes.Item(0).Remove()
                 Next i
 
-                ' Now re-add the nodes switching the positions of the current
-                ' ToNode and the target drop node
+                ' Now re-add the nodes moving the current ToNode to the place of the
+                ' target drop node: next to each other the two switch positions, and
+                ' the nodes between them shift by one, as the XML does on the drop
                 For i = 0 To j - 1
                     If new_nodes(i) Is tree_node Then
+                        If Array.IndexOf(new_nodes, drag_node) < i Then parent_node.Nodes.Add(tree_node)
                         parent_node.Nodes.Add(drag_node)
-                    ElseIf new_nodes(i) Is drag_node Then
-                        parent_node.Nodes.Add(tree_node)
-                    Else
+                        If Array.IndexOf(new_nodes, drag_node) > i Then parent_node.Nodes.Add(tree_node)
+                    ElseIf Not (new_nodes(i) Is drag_node) Then
                         parent_node.Nodes.Add(new_nodes(i))
                     End If
                 Next
@@ -350,8 +366,13 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
             End If
         Else
             ' If the tree_node is our parent, then dont allow
-            ' the drop since we can only swap between siblings
-            If drag_node.Parent Is tree_node Then
+            ' the drop since we can only swap between siblings, nor
+            ' if it lies below the drag node, which cannot hold itself
+            Dim ancestor As TreeNode = tree_node.Parent
+            Do Until ancestor Is Nothing OrElse ancestor Is drag_node
+                ancestor = ancestor.Parent
+            Loop
+            If drag_node.Parent Is tree_node Or ancestor Is drag_node Then
                 e.Effect = DragDropEffects.None
             Else
                 e.Effect = DragDropEffects.Move
