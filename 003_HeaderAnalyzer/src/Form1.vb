@@ -26,8 +26,8 @@ Public Class Form1
     ''' nothing and still returns True.
     ''' </summary>
     Private Function EditVXT(ByVal file As String, ByVal textureIndex As Integer, ByVal alphaType As Integer) As Boolean
-        Dim fs As New FileStream(file, FileMode.Open)
-        Dim br As New BinaryWriter(fs)
+        Dim fs As FileStream = Nothing
+        Dim br As BinaryWriter = Nothing
 
         Dim start As Integer = 20
         ' Records start after a 20-byte header. For textureIndex 2 the two mode bytes are at 20 +
@@ -36,6 +36,8 @@ Public Class Form1
         start = start + 4       '4 bytes from within textureIndex
 
         Try
+            fs = New FileStream(file, FileMode.Open)
+            br = New BinaryWriter(fs)
             br.Seek(start, SeekOrigin.Begin)
 
             Select Case (alphaType)
@@ -57,8 +59,8 @@ Public Class Form1
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            br.Close()
-            fs.Close()
+            If Not (br Is Nothing) Then br.Close()
+            If Not (fs Is Nothing) Then fs.Close()
         End Try
 
     End Function
@@ -68,7 +70,13 @@ Public Class Form1
         Dim SelectOn As Boolean = True
 
         ' MultiSelect is False, so at most one row matches. The button for the row's current mode
-        ' is disabled, and a row with an unknown mode leaves the buttons as they were.
+        ' is disabled, and a row with an unknown mode leaves the buttons as they were. With no row
+        ' selected there is no record to write, so all three are disabled.
+        If lstTextures.SelectedItems.Count = 0 Then
+            btnSpec.Enabled = False
+            btnTransA.Enabled = False
+            btnTransB.Enabled = False
+        End If
         For x = 0 To lstTextures.Items.Count - 1
             If lstTextures.Items.Item(x).Selected = SelectOn Then
                 grpBox.Text = lstTextures.Items.Item(x).Text
@@ -111,93 +119,100 @@ Public Class Form1
         res = file.ShowDialog
         If res = DialogResult.OK Then txtFile.Text = file.FileName Else btnLoad.Enabled = True : Exit Sub
 
-        Dim fs As New FileStream(txtFile.Text, FileMode.Open)
-        Dim br As New BinaryReader(fs)
-        'get at texture info
-        br.ReadBytes(8)
-        ' Header byte 8 is the texture count, so at most 255 records are listed. Bytes 9 to 19 are
-        ' skipped to reach the first record at offset 20.
-        tMaps = br.ReadByte()
+        Dim fs As FileStream = Nothing
+        Dim br As BinaryReader = Nothing
+        Try
+            fs = New FileStream(txtFile.Text, FileMode.Open)
+            br = New BinaryReader(fs)
+            'get at texture info
+            br.ReadBytes(8)
+            ' Header byte 8 is the texture count, so at most 255 records are listed. Bytes 9 to 19 are
+            ' skipped to reach the first record at offset 20.
+            tMaps = br.ReadByte()
 
-        br.ReadBytes(11)
-        textures = Int(tMaps.ToString)
+            br.ReadBytes(11)
+            textures = Int(tMaps.ToString)
 
-        For x = 0 To textures - 1
-            ' If the file ends early, ReadBytes returns fewer than 36 bytes and the indexing below
-            ' throws.
-            bytes = br.ReadBytes(36)
+            For x = 0 To textures - 1
+                ' If the file ends early, ReadBytes returns fewer than 36 bytes and the indexing below
+                ' throws.
+                bytes = br.ReadBytes(36)
 
-            textureNo = "Tex" + x.ToString
-            ' The four bytes are joined as decimal text, not added as a number. For Specular,
-            ' EditVXT writes 0x1b (27) and 0x24 (36) at record bytes 4 and 5, so with bytes 6 and
-            ' 7 zero this gives "0" + "0" + "36" + "27" = 3627. In the same way, 0x09, 0x24 gives
-            ' 369 and 0x1b, 0x25 gives 3727.
-            textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
-            ' This is joined the same way as textureName. A byte 20 of 12 with bytes 21 to 23 zero
-            ' gives "00012", so ddsType is 12 and the label is DXT1.
-            dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
-            ddsType = CInt(dxtlume)
-            ' The joined text is converted implicitly to Integer. Byte 25 = 0 and byte 24 = 10
-            ' give "010", which is 10 and becomes 256 below.
-            length = bytes(25).ToString + bytes(24).ToString
-            height = bytes(27).ToString + bytes(26).ToString
-            width = CInt(length)
-            height = CInt(height)
-            ' tMaps is reused here for the mipmap count. This does not change the loop, because
-            ' textures holds the header count and For evaluates its bound once.
-            tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
+                textureNo = "Tex" + x.ToString
+                ' The four bytes are joined as decimal text, not added as a number. For Specular,
+                ' EditVXT writes 0x1b (27) and 0x24 (36) at record bytes 4 and 5, so with bytes 6 and
+                ' 7 zero this gives "0" + "0" + "36" + "27" = 3627. In the same way, 0x09, 0x24 gives
+                ' 369 and 0x1b, 0x25 gives 3727.
+                textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
+                ' This is joined the same way as textureName. A byte 20 of 12 with bytes 21 to 23 zero
+                ' gives "00012", so ddsType is 12 and the label is DXT1.
+                dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
+                ddsType = CInt(dxtlume)
+                ' The joined text is converted implicitly to Integer. Byte 25 = 0 and byte 24 = 10
+                ' give "010", which is 10 and becomes 256 below.
+                length = bytes(25).ToString + bytes(24).ToString
+                height = bytes(27).ToString + bytes(26).ToString
+                width = CInt(length)
+                height = CInt(height)
+                ' tMaps is reused here for the mipmap count. This does not change the loop, because
+                ' textures holds the header count and For evaluates its bound once.
+                tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
 
-            Select Case ddsType
-                Case 11 'luminance
-                    dxtlume = "P256s"
-                Case 12
-                    dxtlume = "DXT1"
-                Case 14
-                    dxtlume = "DXT2"
-                Case 15
-                    dxtlume = "DXT5"
-                Case Else
-                    dxtlume = "xxxx"
-            End Select
+                Select Case ddsType
+                    Case 11 'luminance
+                        dxtlume = "P256s"
+                    Case 12
+                        dxtlume = "DXT1"
+                    Case 14
+                        dxtlume = "DXT2"
+                    Case 15
+                        dxtlume = "DXT5"
+                    Case Else
+                        dxtlume = "xxxx"
+                End Select
 
-            Select Case CInt(textureName)
-                Case 3627 'no alpha -- non-transparent ("Specular")
-                    texString = "Specular"
-                Case 369 ' no direct alpha -- transparent A
-                    texString = "Transparent A"
-                Case 3727 ' luminance or direct alpha -- transparent B
-                    texString = "Transparent B"
-                Case Else
-                    texString = "xxxx"
-            End Select
+                Select Case CInt(textureName)
+                    Case 3627 'no alpha -- non-transparent ("Specular")
+                        texString = "Specular"
+                    Case 369 ' no direct alpha -- transparent A
+                        texString = "Transparent A"
+                    Case 3727 ' luminance or direct alpha -- transparent B
+                        texString = "Transparent B"
+                    Case Else
+                        texString = "xxxx"
+                End Select
 
-            ' Only the stored values 10 and 20 are mapped, to 256 and 512. Any other value is
-            ' shown as read.
-            If width = 10 Then
-                width = 256
-            End If
-            If width = 20 Then
-                width = 512
-            End If
-            If height = 10 Then
-                height = 256
-            End If
-            If height = 20 Then
-                height = 512
-            End If
+                ' Only the stored values 10 and 20 are mapped, to 256 and 512. Any other value is
+                ' shown as read.
+                If width = 10 Then
+                    width = 256
+                End If
+                If width = 20 Then
+                    width = 512
+                End If
+                If height = 10 Then
+                    height = 256
+                End If
+                If height = 20 Then
+                    height = 512
+                End If
 
-            ' Rows are inserted in file order, so a row's Index equals the record index that
-            ' EditVXT uses.
-            lstTextures.Items.Insert(x, Trim(textureNo))
+                ' Rows are inserted in file order, so a row's Index equals the record index that
+                ' EditVXT uses.
+                lstTextures.Items.Insert(x, Trim(textureNo))
 
-            lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
-        Next
-        br.Close()
-        fs.Close()
+                lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
+            Next
+        Catch ex As Exception
+            MessageBox.Show(ex.ToString)
+        Finally
+            If Not (br Is Nothing) Then br.Close()
+            If Not (fs Is Nothing) Then fs.Close()
+        End Try
 
         Me.lstTextures.Refresh()
         btnLoad.Enabled = True
@@ -262,75 +277,82 @@ Public Class Form1
         btnTransB.Enabled = False
         grpBox.Text = ""
 
-        Dim fs As New FileStream(txtFile.Text, FileMode.Open)
-        Dim br As New BinaryReader(fs)
-        'get at texture info
-        br.ReadBytes(8)
-        tMaps = br.ReadByte()
+        Dim fs As FileStream = Nothing
+        Dim br As BinaryReader = Nothing
+        Try
+            fs = New FileStream(txtFile.Text, FileMode.Open)
+            br = New BinaryReader(fs)
+            'get at texture info
+            br.ReadBytes(8)
+            tMaps = br.ReadByte()
 
-        br.ReadBytes(11)
-        textures = Int(tMaps.ToString)
+            br.ReadBytes(11)
+            textures = Int(tMaps.ToString)
 
-        For x = 0 To textures - 1
-            bytes = br.ReadBytes(36)
+            For x = 0 To textures - 1
+                bytes = br.ReadBytes(36)
 
-            textureNo = "Tex" + x.ToString
-            textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
-            dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
-            ddsType = CInt(dxtlume)
-            length = bytes(25).ToString + bytes(24).ToString
-            height = bytes(27).ToString + bytes(26).ToString
-            width = CInt(length)
-            height = CInt(height)
-            tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
+                textureNo = "Tex" + x.ToString
+                textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
+                dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
+                ddsType = CInt(dxtlume)
+                length = bytes(25).ToString + bytes(24).ToString
+                height = bytes(27).ToString + bytes(26).ToString
+                width = CInt(length)
+                height = CInt(height)
+                tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
 
-            Select Case ddsType
-                Case 11 'luminance
-                    dxtlume = "P256s"
-                Case 12
-                    dxtlume = "DXT1"
-                Case 14
-                    dxtlume = "DXT2"
-                Case 15
-                    dxtlume = "DXT5"
-                Case Else
-                    dxtlume = "xxxx"
-            End Select
+                Select Case ddsType
+                    Case 11 'luminance
+                        dxtlume = "P256s"
+                    Case 12
+                        dxtlume = "DXT1"
+                    Case 14
+                        dxtlume = "DXT2"
+                    Case 15
+                        dxtlume = "DXT5"
+                    Case Else
+                        dxtlume = "xxxx"
+                End Select
 
-            Select Case CInt(textureName)
-                Case 3627 'no alpha -- non-transparent ("Specular")
-                    texString = "Specular"
-                Case 369 ' no direct alpha -- transparent A
-                    texString = "Transparent A"
-                Case 3727 ' luminance or direct alpha -- transparent B
-                    texString = "Transparent B"
-                Case Else
-                    texString = "xxxx"
-            End Select
+                Select Case CInt(textureName)
+                    Case 3627 'no alpha -- non-transparent ("Specular")
+                        texString = "Specular"
+                    Case 369 ' no direct alpha -- transparent A
+                        texString = "Transparent A"
+                    Case 3727 ' luminance or direct alpha -- transparent B
+                        texString = "Transparent B"
+                    Case Else
+                        texString = "xxxx"
+                End Select
 
-            If width = 10 Then
-                width = 256
-            End If
-            If width = 20 Then
-                width = 512
-            End If
-            If height = 10 Then
-                height = 256
-            End If
-            If height = 20 Then
-                height = 512
-            End If
+                If width = 10 Then
+                    width = 256
+                End If
+                If width = 20 Then
+                    width = 512
+                End If
+                If height = 10 Then
+                    height = 256
+                End If
+                If height = 20 Then
+                    height = 512
+                End If
 
-            lstTextures.Items.Insert(x, Trim(textureNo))
+                lstTextures.Items.Insert(x, Trim(textureNo))
 
-            lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
-            lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
-        Next
-        br.Close()
-        fs.Close()
+                lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
+            Next
+        Catch ex As Exception
+            MessageBox.Show(ex.ToString)
+        Finally
+            If Not (br Is Nothing) Then br.Close()
+            If Not (fs Is Nothing) Then fs.Close()
+        End Try
 
         Me.lstTextures.Refresh()
     End Sub

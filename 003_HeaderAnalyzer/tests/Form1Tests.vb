@@ -81,6 +81,14 @@ Public Class Form1Tests
         Dialogs.Run(AddressOf Find(Of Button)("btnLoad").PerformClick, New String() {Nothing})
         Assert.Empty(List().Items)
         Assert.True(Find(Of Button)("btnLoad").Enabled)
+
+        ' A file that ends inside its second record lists the first, says why and lets go of it.
+        File.WriteAllBytes(path, Archive().Take(20 + 36 + 10).ToArray())
+        Dim messages = Dialogs.Run(AddressOf Find(Of Button)("btnLoad").PerformClick, path)
+        Assert.StartsWith(": System.IndexOutOfRangeException", messages.Single())
+        Assert.Equal({"Tex0"}, List().Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+        Assert.True(Find(Of Button)("btnLoad").Enabled)
+        File.Open(path, FileMode.Open).Close()
     End Sub
 
     <Fact>
@@ -94,6 +102,10 @@ Public Class Form1Tests
             Assert.Equal("Tex" & index, Find(Of GroupBox)("grpBox").Text)
             Assert.Equal(expected(index), Buttons())
         Next
+
+        ' With the row deselected, no button is left to write to it.
+        List().Items(2).Selected = False
+        Assert.Equal({False, False, False}, Buttons())
     End Sub
 
     <Fact>
@@ -110,6 +122,13 @@ Public Class Form1Tests
             Assert.Equal(bytes, File.ReadAllBytes(path))
             Assert.Equal(change(2), Row(index)(1))
         Next
+
+        ' A file gone since the load is reported, not written.
+        List().Items(0).Selected = True
+        File.Delete(path)
+        Dim messages = Dialogs.Run(AddressOf Find(Of Button)("btnTransA").PerformClick)
+        Assert.Equal(": Error", messages(1))
+        Assert.All(messages.Where(Function(m, i) i <> 1), Sub(m) Assert.StartsWith(": System.IO.FileNotFoundException", m))
     End Sub
 
 End Class
