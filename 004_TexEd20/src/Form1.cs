@@ -322,6 +322,8 @@ namespace TexEd_2._0
 			btnSpec.Enabled = false;
 			btnTransA.Enabled = false;
 			btnTransB.Enabled = false;
+			btnExport.Enabled = false;
+			btnImport.Enabled = false;
 
 			// Clear Group Box
 			grpBox.Text = "";
@@ -356,12 +358,11 @@ namespace TexEd_2._0
 			// Convert the Texture items to INT
 			intTexItems = System.Convert.ToInt32(_byte.ToString());
 
-			// The count is one byte, so at most 255 entries are listed. The loop body runs at
-			// least once, even for a count of 0.
+			// The count is one byte, so at most 255 entries are listed.
 			int counter = 0;
 			
 			// Parse per texture
-			do
+			while (counter <= intTexItems - 1)
 			{	
 				// Put the 36 bytes into a byte array
 				_total = brVXT.ReadBytes(36);
@@ -467,7 +468,7 @@ namespace TexEd_2._0
 
 				counter++;
 
-			} while (counter <= intTexItems - 1);
+			}
 
 			// Close all Files
 			brVXT.Close();
@@ -563,6 +564,8 @@ namespace TexEd_2._0
 			btnSpec.Enabled = false;
 			btnTransA.Enabled = false;
 			btnTransB.Enabled = false;
+			btnExport.Enabled = false;
+			btnImport.Enabled = false;
 
 			// Clear Group Box
 			grpBox.Text = "";
@@ -588,7 +591,7 @@ namespace TexEd_2._0
 			int counter = 0;
 			
 			// Parse per texture
-			do
+			while (counter <= intTexItems - 1)
 			{	
 				// Put the 36 bytes into a byte array
 				_total = brVXT.ReadBytes(36);
@@ -697,7 +700,7 @@ namespace TexEd_2._0
 
 				counter++;
 
-			} while (counter <= intTexItems - 1);
+			}
 
 			// Close all Files
 			brVXT.Close();
@@ -930,9 +933,18 @@ namespace TexEd_2._0
 			System.Windows.Forms.ListView.SelectedListViewItemCollection collectionMy = lstTextures.SelectedItems;
 
 			// The preview is built before the buttons change. The event also fires when the
-			// selection is cleared; the loop then does not run and the buttons keep their state.
-			// Alpha text other than the three known names also leaves them as they were.
+			// selection is cleared; the buttons then have no texture to work on and are disabled.
+			// Alpha text other than the three known names leaves them as they were.
 			Export();
+
+			if (collectionMy.Count == 0)
+			{
+				btnSpec.Enabled = false;
+				btnTransA.Enabled = false;
+				btnTransB.Enabled = false;
+				btnExport.Enabled = false;
+				btnImport.Enabled = false;
+			}
 
 			foreach (System.Windows.Forms.ListViewItem actItem in collectionMy)
 			{
@@ -985,7 +997,7 @@ namespace TexEd_2._0
                 MessageBox.Show("Error");
 
 			// Re-reading the file makes the alpha column show the value just written. It also
-			// clears the selection and disables the three alpha buttons.
+			// clears the selection and disables the alpha, Export and Import buttons.
 			ReloadView();
 		}
 
@@ -1095,6 +1107,7 @@ namespace TexEd_2._0
 			// Setup DDS Writer
 			BinaryWriter brDDS = new BinaryWriter(fsDDS);
 
+			FileStream fsVXT = null;
 			try
 			{
 				// Create Header for DDS file
@@ -1103,7 +1116,7 @@ namespace TexEd_2._0
 				CreateEnd(brDDS, lstTextures.Items[itemNum].SubItems[5].Text);
 
 				// Open VXT file
-				FileStream fsVXT = new FileStream(txtFile.Text, FileMode.Open);
+				fsVXT = new FileStream(txtFile.Text, FileMode.Open);
 
 				// Seek to start of raw data
 				BinaryReader brVXT = new BinaryReader(fsVXT);
@@ -1126,6 +1139,8 @@ namespace TexEd_2._0
 			}
 			catch (Exception ex)
 			{
+				// A read past the end of the archive leaves it open otherwise.
+				if (fsVXT != null) { fsVXT.Close(); }
 				MessageBox.Show("Error Creating File!\n" + "Error Type: " + ex.ToString());
 			}
 			finally
@@ -1201,15 +1216,15 @@ namespace TexEd_2._0
 					brTemp.Write(_byte);
 
 					// lenRemain ends as file length minus offset minus Size, for example 100000 -
-					// 16384 - 43008 = 40608 tail bytes. The archive then skips as many bytes as
-					// the DDS holds after its header, so the tail lines up with the end of the old
-					// texture only when that count equals Size. A DDS shorter than 128 + Size
+					// 16384 - 43008 = 40608 tail bytes. The archive then skips the Size bytes of
+					// the old texture, so the tail lines up with its end; bytes of the DDS past
+					// Size, such as further mipmaps, are left out. A DDS shorter than 128 + Size
 					// makes ReadByte throw, and the catch reports it.
 					lenRemain--;
 				}
 
-				// Size of the remaining texture is re-calculated (due to the increase in size brought on by the mipmaps)
-				brVXT.ReadBytes((Int32)brDDS.BaseStream.Length - 128);
+				// Skip the old texture
+				brVXT.ReadBytes(System.Convert.ToInt32(lstTextures.Items[itemNum].SubItems[7].Text));
 
 				// Read remaining contents of original VXT to temp
 				for (int i = 0; i < lenRemain; i++)
@@ -1299,6 +1314,7 @@ namespace TexEd_2._0
 				// Setup DDS Writer
 				BinaryWriter brDDS = new BinaryWriter(fsDDS);
 
+				FileStream fsVXT = null;
 				try
 				{
 					// Create Header for DDS file
@@ -1307,7 +1323,7 @@ namespace TexEd_2._0
 					CreateEnd(brDDS, lstTextures.Items[itemNum].SubItems[5].Text);
 
 					// Open VXT file
-					FileStream fsVXT = new FileStream(txtFile.Text, FileMode.Open);
+					fsVXT = new FileStream(txtFile.Text, FileMode.Open);
 
 					// Seek to start of raw data
 					BinaryReader brVXT = new BinaryReader(fsVXT);
@@ -1328,6 +1344,7 @@ namespace TexEd_2._0
 				}
 				catch (Exception ex)
 				{
+					if (fsVXT != null) { fsVXT.Close(); }
 					MessageBox.Show("Error Creating Preview!\n" + "Error Type: " + ex.ToString());
 				}
 				finally
@@ -1354,7 +1371,8 @@ namespace TexEd_2._0
 					strTGAMain = "tempmain.bmp";
 
 				long isDDStoTGA = drawClass.ConvertDDStoTGA(strDDS, strTGA);
-				long isTGAtoBMP = drawClass.ConvertTGAtoBMPS(strTGA, strTGAMain, strTGAAlpha);
+				// Both bitmaps are built, so that Show Alpha can switch to either of them.
+				long isTGAtoBMP = drawClass.ConvertTGAtoBMPS(strTGA, "tempmain.bmp", strTGAAlpha);
 
 				pic1.ImageLocation = strTGAMain;
 

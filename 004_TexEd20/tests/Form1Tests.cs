@@ -154,6 +154,10 @@ namespace TexEd_2._0.Tests
 			// DXT2 is decoded with the DXT3 layout of its blocks.
 			List.Items[2].Selected = true;
 			Assert.Equal(Color.FromArgb(0, 0, 255), Picture(dxt1).GetPixel(7, 7));
+
+			// With the row deselected, no button is left to work on it.
+			List.Items[2].Selected = false;
+			Assert.DoesNotContain(true, new[] { "btnSpec", "btnTransA", "btnTransB", "btnExport", "btnImport" }.Select(b => Find<Button>(b).Enabled));
 		}
 
 		[Fact]
@@ -179,6 +183,8 @@ namespace TexEd_2._0.Tests
 			expected[61] = 0x24;
 			Assert.Equal(expected, File.ReadAllBytes(path));
 			Assert.Equal("Transparent A", Row(1)[1]);
+			// The reload leaves no row selected, so Export and Import wait for one.
+			Assert.False(Find<Button>("btnExport").Enabled || Find<Button>("btnImport").Enabled);
 		}
 
 		[Fact]
@@ -214,9 +220,10 @@ namespace TexEd_2._0.Tests
 			Assert.StartsWith(": Error Importing File!", Dialogs.Run(Find<Button>("btnImport").PerformClick, dds).Single());
 			Assert.Equal(before, File.ReadAllBytes(path));
 
-			// The failed import leaves nothing behind that stops the next one.
+			// The failed import leaves nothing behind that stops the next one. Of a longer DDS,
+			// such as one with more mipmaps, the texture's size is taken.
 			byte[] texture = Enumerable.Repeat((byte)7, 32).ToArray();
-			File.WriteAllBytes(dds, new byte[128].Concat(texture).ToArray());
+			File.WriteAllBytes(dds, new byte[128].Concat(texture).Concat(new byte[] { 9, 9, 9, 9, 9, 9, 9, 9 }).ToArray());
 			Assert.Empty(Dialogs.Run(Find<Button>("btnImport").PerformClick, dds));
 			Assert.Equal(before.Take(0x80).Concat(texture).Concat(before.Skip(0x80 + 32)), File.ReadAllBytes(path));
 		}
