@@ -27,31 +27,29 @@ Public Class Form1
     ''' </summary>
     Private Function EditVXT(ByVal file As String, ByVal textureIndex As Integer, ByVal alphaType As Integer) As Boolean
         Dim fs As FileStream = Nothing
-        Dim br As BinaryWriter = Nothing
+        Dim bw As BinaryWriter = Nothing
 
         Dim start As Integer = 20
         ' Records start after a 20-byte header. For textureIndex 2 the two mode bytes are at 20 +
-        ' 72 + 4 = 96, which must match the layout read in btnLoad_Click_1 and ReloadView.
+        ' 72 + 4 = 96, which must match the layout read in btnLoad_Click and ReloadView.
         start = start + (textureIndex * 36)         '36 bytes each textureIndex
         start = start + 4       '4 bytes from within textureIndex
 
         Try
             fs = New FileStream(file, FileMode.Open)
-            br = New BinaryWriter(fs)
-            br.Seek(start, SeekOrigin.Begin)
+            bw = New BinaryWriter(fs)
+            bw.Seek(start, SeekOrigin.Begin)
 
             Select Case (alphaType)
                 Case (0)
-                    ' Integer.Parse gives 27, and ToString with Convert.ToByte turns that back
-                    ' into the single byte 27. BinaryWriter writes one byte per call.
-                    br.Write(Convert.ToByte(Integer.Parse("1b", Globalization.NumberStyles.HexNumber).ToString)) 'specular
-                    br.Write(Convert.ToByte(Integer.Parse("24", Globalization.NumberStyles.HexNumber).ToString))
+                    bw.Write(CByte(&H1B)) 'specular
+                    bw.Write(CByte(&H24))
                 Case (1)
-                    br.Write(Convert.ToByte(Integer.Parse("09", Globalization.NumberStyles.HexNumber).ToString)) 'transparent A
-                    br.Write(Convert.ToByte(Integer.Parse("24", Globalization.NumberStyles.HexNumber).ToString))
+                    bw.Write(CByte(&H9)) 'transparent A
+                    bw.Write(CByte(&H24))
                 Case (2)
-                    br.Write(Convert.ToByte(Integer.Parse("1b", Globalization.NumberStyles.HexNumber).ToString)) 'transparent B
-                    br.Write(Convert.ToByte(Integer.Parse("25", Globalization.NumberStyles.HexNumber).ToString))
+                    bw.Write(CByte(&H1B)) 'transparent B
+                    bw.Write(CByte(&H25))
             End Select
 
             Return True
@@ -59,7 +57,7 @@ Public Class Form1
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         Finally
-            If Not (br Is Nothing) Then br.Close()
+            If Not (bw Is Nothing) Then bw.Close()
             If Not (fs Is Nothing) Then fs.Close()
         End Try
 
@@ -67,7 +65,6 @@ Public Class Form1
 
     Private Sub lstTextures_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstTextures.SelectedIndexChanged
         Dim x As Integer
-        Dim SelectOn As Boolean = True
 
         ' MultiSelect is False, so at most one row matches. The button for the row's current mode
         ' is disabled, and a row with an unknown mode leaves the buttons as they were. With no row
@@ -78,7 +75,7 @@ Public Class Form1
             btnTransB.Enabled = False
         End If
         For x = 0 To lstTextures.Items.Count - 1
-            If lstTextures.Items.Item(x).Selected = SelectOn Then
+            If lstTextures.Items.Item(x).Selected Then
                 grpBox.Text = lstTextures.Items.Item(x).Text
 
                 If lstTextures.Items.Item(x).SubItems.Item(1).Text = "Specular" Then
@@ -98,10 +95,10 @@ Public Class Form1
         Next
     End Sub
 
-    Private Sub btnLoad_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoad.Click
-        Dim tMaps, textures, length, width, height, x, ddsType As Integer
+    Private Sub btnLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoad.Click
+        Dim tMaps, textures, width, height, x, ddsType As Integer
         Dim bytes(35) As Byte
-        Dim textureName, texString, dxtlume, textureNo As String
+        Dim alphaCode, alphaName, ddsName, textureNo As String
         Dim file As New OpenFileDialog
         Dim res As DialogResult
 
@@ -131,7 +128,7 @@ Public Class Form1
             tMaps = br.ReadByte()
 
             br.ReadBytes(11)
-            textures = Int(tMaps.ToString)
+            textures = tMaps
 
             For x = 0 To textures - 1
                 ' If the file ends early, ReadBytes returns fewer than 36 bytes and the indexing below
@@ -143,43 +140,40 @@ Public Class Form1
                 ' EditVXT writes 0x1b (27) and 0x24 (36) at record bytes 4 and 5, so with bytes 6 and
                 ' 7 zero this gives "0" + "0" + "36" + "27" = 3627. In the same way, 0x09, 0x24 gives
                 ' 369 and 0x1b, 0x25 gives 3727.
-                textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
-                ' This is joined the same way as textureName. A byte 20 of 12 with bytes 21 to 23 zero
+                alphaCode = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
+                ' This is joined the same way as alphaCode. A byte 20 of 12 with bytes 21 to 23 zero
                 ' gives "00012", so ddsType is 12 and the label is DXT1.
-                dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
-                ddsType = CInt(dxtlume)
-                ' The joined text is converted implicitly to Integer. Byte 25 = 0 and byte 24 = 10
-                ' give "010", which is 10 and becomes 256 below.
-                length = bytes(25).ToString + bytes(24).ToString
-                height = bytes(27).ToString + bytes(26).ToString
-                width = CInt(length)
-                height = CInt(height)
+                ddsType = CInt(bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString)
+                ' Width and height are joined the same way. Byte 25 = 0 and byte 24 = 10 give "010",
+                ' which is 10 and becomes 256 below.
+                width = CInt(bytes(25).ToString + bytes(24).ToString)
+                height = CInt(bytes(27).ToString + bytes(26).ToString)
                 ' tMaps is reused here for the mipmap count. This does not change the loop, because
                 ' textures holds the header count and For evaluates its bound once.
                 tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
 
                 Select Case ddsType
                     Case 11 'luminance
-                        dxtlume = "P256s"
+                        ddsName = "P256s"
                     Case 12
-                        dxtlume = "DXT1"
+                        ddsName = "DXT1"
                     Case 14
-                        dxtlume = "DXT2"
+                        ddsName = "DXT2"
                     Case 15
-                        dxtlume = "DXT5"
+                        ddsName = "DXT5"
                     Case Else
-                        dxtlume = "xxxx"
+                        ddsName = "xxxx"
                 End Select
 
-                Select Case CInt(textureName)
+                Select Case CInt(alphaCode)
                     Case 3627 'no alpha -- non-transparent ("Specular")
-                        texString = "Specular"
+                        alphaName = "Specular"
                     Case 369 ' no direct alpha -- transparent A
-                        texString = "Transparent A"
+                        alphaName = "Transparent A"
                     Case 3727 ' luminance or direct alpha -- transparent B
-                        texString = "Transparent B"
+                        alphaName = "Transparent B"
                     Case Else
-                        texString = "xxxx"
+                        alphaName = "xxxx"
                 End Select
 
                 ' Only the stored values 10 and 20 are mapped, to 256 and 512. Any other value is
@@ -201,8 +195,8 @@ Public Class Form1
                 ' EditVXT uses.
                 lstTextures.Items.Insert(x, Trim(textureNo))
 
-                lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(alphaName))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(ddsName))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
@@ -262,13 +256,13 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Repeats the parsing in btnLoad_Click_1 on the path in txtFile, so the list shows the bytes
+    ''' Repeats the parsing in btnLoad_Click on the path in txtFile, so the list shows the bytes
     ''' just written. Both copies must change together.
     ''' </summary>
     Private Sub ReloadView()
-        Dim tMaps, textures, length, width, height, x, ddsType As Integer
+        Dim tMaps, textures, width, height, x, ddsType As Integer
         Dim bytes(35) As Byte
-        Dim textureName, texString, dxtlume, textureNo As String
+        Dim alphaCode, alphaName, ddsName, textureNo As String
 
         lstTextures.Items.Clear()
 
@@ -287,43 +281,40 @@ Public Class Form1
             tMaps = br.ReadByte()
 
             br.ReadBytes(11)
-            textures = Int(tMaps.ToString)
+            textures = tMaps
 
             For x = 0 To textures - 1
                 bytes = br.ReadBytes(36)
 
                 textureNo = "Tex" + x.ToString
-                textureName = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
-                dxtlume = bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString
-                ddsType = CInt(dxtlume)
-                length = bytes(25).ToString + bytes(24).ToString
-                height = bytes(27).ToString + bytes(26).ToString
-                width = CInt(length)
-                height = CInt(height)
+                alphaCode = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
+                ddsType = CInt(bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString)
+                width = CInt(bytes(25).ToString + bytes(24).ToString)
+                height = CInt(bytes(27).ToString + bytes(26).ToString)
                 tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
 
                 Select Case ddsType
                     Case 11 'luminance
-                        dxtlume = "P256s"
+                        ddsName = "P256s"
                     Case 12
-                        dxtlume = "DXT1"
+                        ddsName = "DXT1"
                     Case 14
-                        dxtlume = "DXT2"
+                        ddsName = "DXT2"
                     Case 15
-                        dxtlume = "DXT5"
+                        ddsName = "DXT5"
                     Case Else
-                        dxtlume = "xxxx"
+                        ddsName = "xxxx"
                 End Select
 
-                Select Case CInt(textureName)
+                Select Case CInt(alphaCode)
                     Case 3627 'no alpha -- non-transparent ("Specular")
-                        texString = "Specular"
+                        alphaName = "Specular"
                     Case 369 ' no direct alpha -- transparent A
-                        texString = "Transparent A"
+                        alphaName = "Transparent A"
                     Case 3727 ' luminance or direct alpha -- transparent B
-                        texString = "Transparent B"
+                        alphaName = "Transparent B"
                     Case Else
-                        texString = "xxxx"
+                        alphaName = "xxxx"
                 End Select
 
                 If width = 10 Then
@@ -341,8 +332,8 @@ Public Class Form1
 
                 lstTextures.Items.Insert(x, Trim(textureNo))
 
-                lstTextures.Items.Item(x).SubItems.Add(Trim(texString))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(dxtlume))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(alphaName))
+                lstTextures.Items.Item(x).SubItems.Add(Trim(ddsName))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
                 lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
