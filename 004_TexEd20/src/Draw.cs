@@ -7,7 +7,7 @@ using System.Runtime.InteropServices;
 namespace TexEd_2._0
 {
 	/// <summary>
-	/// Turns the preview texture that Export() writes into pictures: the DDS becomes an
+	/// Turns the preview texture that BuildPreview() writes into pictures: the DDS becomes an
 	/// uncompressed 32-bit TGA, and the TGA becomes a colour bitmap and an alpha bitmap.
 	/// Both return 0 on success and 1 on failure, and never throw.
 	/// </summary>

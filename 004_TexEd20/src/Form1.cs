@@ -356,7 +356,7 @@ namespace TexEd_2._0
 			brVXT.ReadBytes(11);
 
 			// Convert the Texture items to INT
-			intTexItems = System.Convert.ToInt32(_byte.ToString());
+			intTexItems = _byte;
 
 			// The count is one byte, so at most 255 entries are listed.
 			int counter = 0;
@@ -381,13 +381,13 @@ namespace TexEd_2._0
 				// Setup Alpha
 				AlphaToInt = System.Convert.ToInt32(_total[7].ToString() + _total[6].ToString() + _total[5].ToString() + _total[4].ToString());
 				// Setup Offset
-				strOffset = String.Format("{0:x2}", System.Convert.ToUInt32(_total[19].ToString()));
+				strOffset = String.Format("{0:x2}", _total[19]);
 				// Bytes 19 down to 16 each become two hex digits, so an offset stored
 				// little-endian as 00 40 01 00 shows as "00014000". Export and import parse this
 				// column back with base 16, so it must stay plain hex with no prefix.
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[18].ToString()));
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[17].ToString()));
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[16].ToString()));
+				strOffset += String.Format("{0:x2}", _total[18]);
+				strOffset += String.Format("{0:x2}", _total[17]);
+				strOffset += String.Format("{0:x2}", _total[16]);
 				// Setup Type
 				intType = System.Convert.ToInt32(_total[23].ToString() + _total[22].ToString() + _total[21].ToString() + _total[20].ToString());
 				// Setup Width
@@ -552,7 +552,6 @@ namespace TexEd_2._0
 			// It reads the path already in txtFile.
 			int intTexItems;
 			byte[] _total = new byte[36];
-			OpenFileDialog dlgOpen = new OpenFileDialog();
 
 			// Do a load
 			btnLoad.Enabled = false;
@@ -586,7 +585,7 @@ namespace TexEd_2._0
 			brVXT.ReadBytes(11);
 
 			// Convert the Texture items to INT
-			intTexItems = System.Convert.ToInt32(_byte.ToString());
+			intTexItems = _byte;
 
 			int counter = 0;
 			
@@ -610,10 +609,10 @@ namespace TexEd_2._0
 				// Setup Alpha
 				AlphaToInt = System.Convert.ToInt32(_total[7].ToString() + _total[6].ToString() + _total[5].ToString() + _total[4].ToString());
 				// Setup Offset
-				strOffset = String.Format("{0:x2}", System.Convert.ToUInt32(_total[19].ToString()));
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[18].ToString()));
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[17].ToString()));
-				strOffset += String.Format("{0:x2}", System.Convert.ToUInt32(_total[16].ToString()));
+				strOffset = String.Format("{0:x2}", _total[19]);
+				strOffset += String.Format("{0:x2}", _total[18]);
+				strOffset += String.Format("{0:x2}", _total[17]);
+				strOffset += String.Format("{0:x2}", _total[16]);
 				// Setup Type
 				intType = System.Convert.ToInt32(_total[23].ToString() + _total[22].ToString() + _total[21].ToString() + _total[20].ToString());
 				// Setup Width
@@ -930,14 +929,14 @@ namespace TexEd_2._0
 
 		private void lstTextures_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
-			System.Windows.Forms.ListView.SelectedListViewItemCollection collectionMy = lstTextures.SelectedItems;
+			System.Windows.Forms.ListView.SelectedListViewItemCollection selectedItems = lstTextures.SelectedItems;
 
 			// The preview is built before the buttons change. The event also fires when the
 			// selection is cleared; the buttons then have no texture to work on and are disabled.
 			// Alpha text other than the three known names leaves them as they were.
-			Export();
+			BuildPreview();
 
-			if (collectionMy.Count == 0)
+			if (selectedItems.Count == 0)
 			{
 				btnSpec.Enabled = false;
 				btnTransA.Enabled = false;
@@ -946,7 +945,7 @@ namespace TexEd_2._0
 				btnImport.Enabled = false;
 			}
 
-			foreach (System.Windows.Forms.ListViewItem actItem in collectionMy)
+			foreach (System.Windows.Forms.ListViewItem actItem in selectedItems)
 			{
 				// Lets set the Group Box label
 				grpBox.Text = actItem.Text;
@@ -1279,19 +1278,17 @@ namespace TexEd_2._0
 			// This only swaps between the bitmaps the last preview left; nothing is reconverted.
 			if (chkAlpha.Checked == true)
 			{
-				string strPath = "tempalpha.bmp";
-				pic1.ImageLocation = strPath;
+				pic1.ImageLocation = "tempalpha.bmp";
 			}
 			else
 			{
-				string strPath = "tempmain.bmp";
-				pic1.ImageLocation = strPath;
+				pic1.ImageLocation = "tempmain.bmp";
 			}
 		}
 
-		#region Export
+		#region BuildPreview
 
-		private void Export()
+		private void BuildPreview()
 		{
 			// Builds the preview. It writes the selected texture to temp.dds, converts it through
 			// temp.tga into the bitmaps, then removes the dds and tga. The bitmaps stay so that
@@ -1362,19 +1359,19 @@ namespace TexEd_2._0
 
 				string strDDS = "temp.dds";
 				string strTGA = "temp.tga";
-				string strTGAAlpha = "tempalpha.bmp";
-				string strTGAMain;
+				string strBMPAlpha = "tempalpha.bmp";
+				string strBMPMain;
 
 				if (chkAlpha.Checked == true)
-					strTGAMain = "tempalpha.bmp";
+					strBMPMain = "tempalpha.bmp";
 				else
-					strTGAMain = "tempmain.bmp";
+					strBMPMain = "tempmain.bmp";
 
-				long isDDStoTGA = drawClass.ConvertDDStoTGA(strDDS, strTGA);
+				drawClass.ConvertDDStoTGA(strDDS, strTGA);
 				// Both bitmaps are built, so that Show Alpha can switch to either of them.
-				long isTGAtoBMP = drawClass.ConvertTGAtoBMPS(strTGA, "tempmain.bmp", strTGAAlpha);
+				drawClass.ConvertTGAtoBMPS(strTGA, "tempmain.bmp", strBMPAlpha);
 
-				pic1.ImageLocation = strTGAMain;
+				pic1.ImageLocation = strBMPMain;
 
 				File.Delete("temp.dds");
 				File.Delete("temp.tga");
