@@ -77,13 +77,13 @@ Partial Public Class frmMain
 
         ' The first match wins, and any id containing "olk" always gets flag 0.
         If selectedNode.Attributes(0).Value.IndexOf("cpudata") <> -1 And selectedNode.Attributes(0).Value.IndexOf("olk") = -1 Then
-            lngFlag = CLng(&H800)
+            lngFlag = &H800
         ElseIf selectedNode.Attributes(0).Value.IndexOf("cdata") <> -1 And selectedNode.Attributes(0).Value.IndexOf("olk") = -1 Then
-            lngFlag = CLng(&H2800)
+            lngFlag = &H2800
         ElseIf selectedNode.Attributes(0).Value.IndexOf("stage") <> -1 And selectedNode.Attributes(0).Value.IndexOf("olk") = -1 Then
-            lngFlag = CLng(&H2000)
+            lngFlag = &H2000
         ElseIf selectedNode.Attributes(0).Value.IndexOf("human") <> -1 And selectedNode.Attributes(0).Value.IndexOf("olk") = -1 Then
-            lngFlag = CLng(&H4000)
+            lngFlag = &H4000
         Else
             lngFlag = 0
         End If
@@ -105,7 +105,7 @@ Partial Public Class frmMain
     ''' or as many of them as the archive holds.
     ''' lngFlag must already be set by btnExport_Click.
     ''' </summary>
-    Private Function ExportFile(ByVal strFileName As String, ByVal lngOffset As Long, ByVal lngSize As Long)
+    Private Sub ExportFile(ByVal strFileName As String, ByVal lngOffset As Long, ByVal lngSize As Long)
         Dim intCtr As Long
         Dim arrInputBuffer() As Byte
         Dim fs As FileStream
@@ -130,7 +130,7 @@ Partial Public Class frmMain
 
         bw.Close()
         fs.Close()
-    End Function
+    End Sub
 
     Private Sub btnFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFile.Click
         ' dlgOpen is shared with btnLoad, so after this the XML dialog also lists all files.
