@@ -403,7 +403,6 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
         xpath_remove_query = Me.buildXPathQuery(drag_node)
         SelectedNode = drag_node
 
-        ' Equality means we perform right-click drag instead.
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
             ' Note this implies we are doing a XML node swap
             right_mouse_drag = True
@@ -477,11 +476,9 @@ Public Class XmlTreeView : Inherits System.Windows.Forms.TreeView
             Dim xml_parent As System.Xml.XmlNode        ' The parent to the new node
             Dim xml_insert As System.Xml.XmlNode        ' The node being inserted
             Dim new_child As TreeNode                   ' The tree node to be created 
-            Dim tmp_node As System.Xml.XmlNode
 
             ' Append the new node
-            tmp_node = new_node.Clone
-            xml_insert = xml_document.ImportNode(tmp_node, True)
+            xml_insert = xml_document.ImportNode(new_node, True)
 
             ' Add the node to the corresponding parent
             Dim xpath_query As String = Me.buildXPathQuery(SelectedNode)
