@@ -114,7 +114,7 @@ Partial Public Class frmMain
 
         ' Offsets are stored in 16-byte units, and the flag is added as a raw byte count. For
         ' example, an offset of 5 with flag &H800 (2048) gives 80 + 2048 = 2128.
-        offset_convert = (lngOffset * 16) + lngFlag
+        offset_convert = (lngOffset * intBuffSize) + lngFlag
 
         br.BaseStream.Seek(offset_convert, SeekOrigin.Begin)
         arrInputBuffer = br.ReadBytes(lngSize)
