@@ -99,7 +99,7 @@ Public Class Form1
         Dim tMaps, textures, width, height, x, ddsType As Integer
         Dim bytes(35) As Byte
         Dim alphaCode, alphaName, ddsName, textureNo As String
-        Dim file As New OpenFileDialog
+        Dim dlgOpen As New OpenFileDialog
         Dim res As DialogResult
 
         btnLoad.Enabled = False
@@ -111,10 +111,10 @@ Public Class Form1
         grpBox.Text = ""
 
         'filter file selection
-        file.Title = "Open file"
-        file.Filter = "VXT File|*.vxt|All Files|*.*"
-        res = file.ShowDialog
-        If res = DialogResult.OK Then txtFile.Text = file.FileName Else btnLoad.Enabled = True : Exit Sub
+        dlgOpen.Title = "Open file"
+        dlgOpen.Filter = "VXT File|*.vxt|All Files|*.*"
+        res = dlgOpen.ShowDialog
+        If res = DialogResult.OK Then txtFile.Text = dlgOpen.FileName Else btnLoad.Enabled = True : Exit Sub
 
         Dim fs As FileStream = Nothing
         Dim br As BinaryReader = Nothing
