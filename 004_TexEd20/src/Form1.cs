@@ -1161,9 +1161,9 @@ namespace TexEd_2._0
 		{
 			// Browse for name and path
 
-			OpenFileDialog fod = new OpenFileDialog();
+			OpenFileDialog dlgOpen = new OpenFileDialog();
 
-			DialogResult results = fod.ShowDialog();
+			DialogResult results = dlgOpen.ShowDialog();
 			if (results != DialogResult.OK) { return; }
 
 			int itemNum = lstTextures.SelectedIndices[0];
@@ -1171,7 +1171,7 @@ namespace TexEd_2._0
 			btnImport.Enabled = false;
 
 			// Open DDS file
-			FileStream fsDDS = new FileStream(fod.FileName, FileMode.Open);
+			FileStream fsDDS = new FileStream(dlgOpen.FileName, FileMode.Open);
 
 			// Setup DDS Reader
 			BinaryReader brDDS = new BinaryReader(fsDDS);
