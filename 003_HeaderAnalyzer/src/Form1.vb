@@ -31,7 +31,7 @@ Public Class Form1
 
         Dim start As Integer = 20
         ' Records start after a 20-byte header. For textureIndex 2 the two mode bytes are at 20 +
-        ' 72 + 4 = 96, which must match the layout read in btnLoad_Click and ReloadView.
+        ' 72 + 4 = 96, which must match the layout read in ReloadView.
         start = start + (textureIndex * 36)         '36 bytes each textureIndex
         start = start + 4       '4 bytes from within textureIndex
 
@@ -96,9 +96,6 @@ Public Class Form1
     End Sub
 
     Private Sub btnLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoad.Click
-        Dim tMaps, textures, width, height, x, ddsType As Integer
-        Dim bytes(35) As Byte
-        Dim alphaCode, alphaName, ddsName, textureNo As String
         Dim dlgOpen As New OpenFileDialog
         Dim res As DialogResult
 
@@ -115,6 +112,69 @@ Public Class Form1
         dlgOpen.Filter = "VXT File|*.vxt|All Files|*.*"
         res = dlgOpen.ShowDialog
         If res = DialogResult.OK Then txtFile.Text = dlgOpen.FileName Else btnLoad.Enabled = True : Exit Sub
+
+        ReloadView()
+        btnLoad.Enabled = True
+
+        Return
+    End Sub
+
+    Private Sub btnSpec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSpec.Click
+        Dim Success As Boolean
+
+        ' SelectedItems.Item(0) needs a selected row. Only the selection handler enables these
+        ' buttons, and ReloadView disables them again.
+        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 0)
+        If Success = False Then
+            MessageBox.Show("Error")
+        Else
+            MessageBox.Show("Success")
+        End If
+
+        ReloadView()
+    End Sub
+
+    Private Sub btnTransA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransA.Click
+        Dim Success As Boolean
+
+        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 1)
+        If Success = False Then
+            MessageBox.Show("Error")
+        Else
+            MessageBox.Show("Success")
+        End If
+
+        ReloadView()
+    End Sub
+
+    Private Sub btnTransB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransB.Click
+        Dim Success As Boolean
+
+        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 2)
+        If Success = False Then
+            MessageBox.Show("Error")
+        Else
+            MessageBox.Show("Success")
+        End If
+
+        ReloadView()
+    End Sub
+
+    ''' <summary>
+    ''' Lists the texture records of the file in txtFile. Load calls it once the file is chosen,
+    ''' and the mode buttons after a write, so that the list shows the bytes just written.
+    ''' </summary>
+    Private Sub ReloadView()
+        Dim tMaps, textures, width, height, x, ddsType As Integer
+        Dim bytes(35) As Byte
+        Dim alphaCode, alphaName, ddsName, textureNo As String
+
+        lstTextures.Items.Clear()
+
+        btnSpec.Enabled = False
+        btnTransA.Enabled = False
+        btnTransB.Enabled = False
+        grpBox.Text = ""
 
         Dim fs As FileStream = Nothing
         Dim br As BinaryReader = Nothing
@@ -193,143 +253,6 @@ Public Class Form1
 
                 ' Rows are inserted in file order, so a row's Index equals the record index that
                 ' EditVXT uses.
-                lstTextures.Items.Insert(x, Trim(textureNo))
-
-                lstTextures.Items.Item(x).SubItems.Add(Trim(alphaName))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(ddsName))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(width.ToString))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(height.ToString))
-                lstTextures.Items.Item(x).SubItems.Add(Trim(tMaps.ToString))
-            Next
-        Catch ex As Exception
-            MessageBox.Show(ex.ToString)
-        Finally
-            If Not (br Is Nothing) Then br.Close()
-            If Not (fs Is Nothing) Then fs.Close()
-        End Try
-
-        Me.lstTextures.Refresh()
-        btnLoad.Enabled = True
-
-        Return
-    End Sub
-
-    Private Sub btnSpec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSpec.Click
-        Dim Success As Boolean
-
-        ' SelectedItems.Item(0) needs a selected row. Only the selection handler enables these
-        ' buttons, and ReloadView disables them again.
-        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 0)
-        If Success = False Then
-            MessageBox.Show("Error")
-        Else
-            MessageBox.Show("Success")
-        End If
-
-        ReloadView()
-    End Sub
-
-    Private Sub btnTransA_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransA.Click
-        Dim Success As Boolean
-
-        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 1)
-        If Success = False Then
-            MessageBox.Show("Error")
-        Else
-            MessageBox.Show("Success")
-        End If
-
-        ReloadView()
-    End Sub
-
-    Private Sub btnTransB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTransB.Click
-        Dim Success As Boolean
-
-        Success = EditVXT(txtFile.Text, lstTextures.SelectedItems.Item(0).Index, 2)
-        If Success = False Then
-            MessageBox.Show("Error")
-        Else
-            MessageBox.Show("Success")
-        End If
-
-        ReloadView()
-    End Sub
-
-    ''' <summary>
-    ''' Repeats the parsing in btnLoad_Click on the path in txtFile, so the list shows the bytes
-    ''' just written. Both copies must change together.
-    ''' </summary>
-    Private Sub ReloadView()
-        Dim tMaps, textures, width, height, x, ddsType As Integer
-        Dim bytes(35) As Byte
-        Dim alphaCode, alphaName, ddsName, textureNo As String
-
-        lstTextures.Items.Clear()
-
-        btnSpec.Enabled = False
-        btnTransA.Enabled = False
-        btnTransB.Enabled = False
-        grpBox.Text = ""
-
-        Dim fs As FileStream = Nothing
-        Dim br As BinaryReader = Nothing
-        Try
-            fs = New FileStream(txtFile.Text, FileMode.Open)
-            br = New BinaryReader(fs)
-            'get at texture info
-            br.ReadBytes(8)
-            tMaps = br.ReadByte()
-
-            br.ReadBytes(11)
-            textures = tMaps
-
-            For x = 0 To textures - 1
-                bytes = br.ReadBytes(36)
-
-                textureNo = "Tex" + x.ToString
-                alphaCode = bytes(7).ToString + bytes(6).ToString + bytes(5).ToString + bytes(4).ToString
-                ddsType = CInt(bytes(23).ToString + bytes(22).ToString + bytes(21).ToString + bytes(20).ToString)
-                width = CInt(bytes(25).ToString + bytes(24).ToString)
-                height = CInt(bytes(27).ToString + bytes(26).ToString)
-                tMaps = bytes(31).ToString + bytes(30).ToString + bytes(29).ToString + bytes(28).ToString
-
-                Select Case ddsType
-                    Case 11 'luminance
-                        ddsName = "P256s"
-                    Case 12
-                        ddsName = "DXT1"
-                    Case 14
-                        ddsName = "DXT2"
-                    Case 15
-                        ddsName = "DXT5"
-                    Case Else
-                        ddsName = "xxxx"
-                End Select
-
-                Select Case CInt(alphaCode)
-                    Case 3627 'no alpha -- non-transparent ("Specular")
-                        alphaName = "Specular"
-                    Case 369 ' no direct alpha -- transparent A
-                        alphaName = "Transparent A"
-                    Case 3727 ' luminance or direct alpha -- transparent B
-                        alphaName = "Transparent B"
-                    Case Else
-                        alphaName = "xxxx"
-                End Select
-
-                If width = 10 Then
-                    width = 256
-                End If
-                If width = 20 Then
-                    width = 512
-                End If
-                If height = 10 Then
-                    height = 256
-                End If
-                If height = 20 Then
-                    height = 512
-                End If
-
                 lstTextures.Items.Insert(x, Trim(textureNo))
 
                 lstTextures.Items.Item(x).SubItems.Add(Trim(alphaName))
